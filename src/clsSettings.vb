@@ -8,6 +8,7 @@ Public Class clsSettings
    Private Const cInstallVersion As String = "InstallVersion"
    Private Const cInstalledPath As String = "InstalledPath"
    Private Const cMinimizeToSystray As String = "MinimizeToSystray"
+   Private Const cRouteProbe As String = "RouteProbe"
    Public Shared AutoStart As Boolean
    Public Shared IpAddress As String
    Public Shared PortNum As Integer
@@ -62,8 +63,8 @@ Public Class clsSettings
          Using Sock As New Socket(AddressFamily.InterNetwork, SocketType.Dgram, ProtocolType.IP)
             ' Connecting a UDP socket sends no packet. It only makes the OS pick the local
             ' interface routed toward that address, which is then read. If this fails, an empty
-            ' string is returned.
-            Sock.Connect("8.8.8.8", 65530)
+            ' string is returned. A stored RouteProbe address replaces the default.
+            Sock.Connect(RegKey.GetValue(cRouteProbe, "8.8.8.8"), 65530)
             Dim EndPoint As Net.IPEndPoint = Sock.LocalEndPoint
             IP = EndPoint.Address.ToString()
          End Using

@@ -78,6 +78,7 @@ Public Class clsTaskList
                 Timer1.Interval = 500
                 Timer1.Start()
                 RaiseEvent TaskStatus(Task, "Failed")
+                m_Running = False
             Else
                 Dim Elapsed = Now - StartTime
                 clsLogger.Log($"Task ""{Task.TaskDescription}"" took {clsCommon.FormatElapsed(Elapsed)}{vbCrLf}", True)
@@ -88,9 +89,9 @@ Public Class clsTaskList
                 Else
                     ' A Nothing status tells listeners that the queue has emptied.
                     RaiseEvent TaskStatus(m_RunningTask, Nothing)
+                    m_Running = False
                 End If
             End If
-            m_Running = False
         Catch ex As Exception
             clsError.ShowError(ex)
         End Try
