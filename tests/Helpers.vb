@@ -50,6 +50,15 @@ Module Helpers
             clsTaskList.AddTask(Task)
         Next
         WaitFor(Function() clsTaskList.TasksWaiting.Count = 0 AndAlso ReadLog(LogFile).Contains(Expected))
+        ' After a failure the queue clears itself 500 ms later: a run must not start before that.
+        If ReadLog(LogFile).Contains("FAILED") Then Threading.Thread.Sleep(700)
         Return ReadLog(LogFile)
+    End Function
+
+    Function FreePort() As Integer
+        Dim Listener As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        Listener.Start()
+        FreePort = CType(Listener.LocalEndpoint, Net.IPEndPoint).Port
+        Listener.Stop()
     End Function
 End Module
