@@ -100,6 +100,8 @@ Public Class clsUpdate
                     Exists = True
                 End If
             Loop
+            ' Closing frees the connection for the next check.
+            sr.Close()
         Catch ex As Exception
             clsError.ShowError(ex)
         End Try

@@ -55,6 +55,29 @@ Module Helpers
         Return ReadLog(LogFile)
     End Function
 
+    ''' <summary>
+    ''' Starts a stand-in from stubs/ out of the tests' folder and waits until it prints that it
+    ''' listens; what it prints goes to Output.
+    ''' </summary>
+    Function StartStandIn(Exe As String, Arguments As String, Output As Text.StringBuilder) As Process
+        Dim StandIn = Process.Start(New ProcessStartInfo(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, Exe), Arguments) With
+            {.UseShellExecute = False, .RedirectStandardOutput = True})
+        AddHandler StandIn.OutputDataReceived, Sub(sender, e)
+                                                   SyncLock Output
+                                                       Output.AppendLine(e.Data)
+                                                   End SyncLock
+                                               End Sub
+        StandIn.BeginOutputReadLine()
+        WaitFor(Function() Printed(Output, "listens on"))
+        Return StandIn
+    End Function
+
+    Function Printed(Output As Text.StringBuilder, Text As String) As Boolean
+        SyncLock Output
+            Return Output.ToString.Contains(Text)
+        End SyncLock
+    End Function
+
     Function FreePort() As Integer
         Dim Listener As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
         Listener.Start()

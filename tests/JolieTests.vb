@@ -14,16 +14,7 @@ Public Class JolieTests
     Sub New()
         clsSettings.IpAddress = "127.0.0.1"
         clsSettings.PortNum = FreePort()
-        Dim Info As New ProcessStartInfo(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "dvdpro.exe"), clsSettings.PortNum.ToString) With
-            {.UseShellExecute = False, .RedirectStandardOutput = True}
-        StandIn = Process.Start(Info)
-        AddHandler StandIn.OutputDataReceived, Sub(sender, e)
-                                                   SyncLock Output
-                                                       Output.AppendLine(e.Data)
-                                                   End SyncLock
-                                               End Sub
-        StandIn.BeginOutputReadLine()
-        WaitFor(Function() Printed("listens on"))
+        StandIn = StartStandIn("dvdpro.exe", clsSettings.PortNum.ToString, Output)
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
@@ -31,9 +22,7 @@ Public Class JolieTests
     End Sub
 
     Private Function Printed(Text As String) As Boolean
-        SyncLock Output
-            Return Output.ToString.Contains(Text)
-        End SyncLock
+        Return Helpers.Printed(Output, Text)
     End Function
 
     Private Sub StopStandIn()

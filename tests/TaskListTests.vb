@@ -28,7 +28,8 @@ Public Class TaskListTests
     Sub FailedTaskIsLoggedAndTheRestDoNotRun()
         Dim LogFile = StartLog()
 
-        Dim Log = RunTasks(LogFile, "Task ""Later"" did not run because a previous task failed.",
+        ' The first task keeps the queue busy until all are queued.
+        Dim Log = RunTasks(LogFile, "Task ""Later"" did not run because a previous task failed.", NewTask(eTaskType.Sleep, "Nap", "1"),
                            NewTask(eTaskType.Executable, "Missing", "/no/such/program"), NewTask(eTaskType.Sleep, "Later", "0"))
 
         Assert.Contains("Task ""Missing"" FAILED: File /no/such/program does not exist.", Log)
