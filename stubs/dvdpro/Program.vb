@@ -7,11 +7,19 @@ Module Program
     Sub Main(Args As String())
         Collection = XElement.Load(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Collection.xml"))
         Dim Port = If(Args.Length > 0, CInt(Args(0)), 41415)
-        Dim Listener As New HttpListener
-        Listener.Prefixes.Add($"http://127.0.0.1:{Port}/")
+        Dim Listener As New TcpListener(IPAddress.Loopback, Port)
         Listener.Start()
         Console.WriteLine($"DVD Profiler stand-in: HTTPJolie listens on 127.0.0.1:{Port}")
-        Do While Answer(Listener.GetContext())
+        Dim Running = True
+        Do While Running
+            Using Client = Listener.AcceptTcpClient(), Stream = Client.GetStream()
+                Dim Reader As New StreamReader(Stream)
+                ' The request line reads e.g. GET /?cmd=%22ping%22 HTTP/1.0.
+                Dim Target = Reader.ReadLine().Split(" "c)(1)
+                Do While Reader.ReadLine() <> String.Empty
+                Loop
+                Running = Answer(Stream, Target)
+            End Using
         Loop
         Listener.Stop()
     End Sub
@@ -19,25 +27,30 @@ Module Program
     ''' <summary>
     ''' Answers one request; False when it asked the program to end.
     ''' </summary>
-    Private Function Answer(Context As HttpListenerContext) As Boolean
-        Dim Query = Context.Request.QueryString
-        Dim Request = Uri.UnescapeDataString(Context.Request.Url.Query)
+    Private Function Answer(Stream As Stream, Target As String) As Boolean
+        Dim Request = Uri.UnescapeDataString(Target.Substring(Math.Max(Target.IndexOf("?"c), 0)))
         Console.WriteLine($"Request {Request}")
+        Dim Query As New Dictionary(Of String, String)
+        For Each Pair In Target.Substring(Target.IndexOf("?"c) + 1).Split("&"c)
+            Dim Parts = Pair.Split({"="c}, 2)
+            If Parts.Length = 2 Then Query(Parts(0)) = Unquote(Uri.UnescapeDataString(Parts(1)))
+        Next
+        Dim Field = Function(Name As String) If(Query.ContainsKey(Name), Query(Name), String.Empty)
 
-        Dim Command = Unquote(Query("cmd"))
+        Dim Command = Field("cmd")
         If Command = "ping" Then
-            Reply(Context, 200, "OK", "1.80")
-        ElseIf Command = "getdata" AndAlso Unquote(Query("item")) = "customcollections" Then
-            Reply(Context, 200, "OK", New XElement("CustomCollections", Collection.Element("CustomCollections").Elements("Collection")).ToString)
+            Reply(Stream, 200, "OK", "1.80")
+        ElseIf Command = "getdata" AndAlso Field("item") = "customcollections" Then
+            Reply(Stream, 200, "OK", New XElement("CustomCollections", Collection.Element("CustomCollections").Elements("Collection")).ToString)
         ElseIf Command = "run" Then
-            Dim Failure = RunFile(Unquote(Query("file")))
-            If Failure Is Nothing Then Reply(Context, 200, "OK", String.Empty) Else Reply(Context, 500, Failure, String.Empty)
-        ElseIf Command = "triggermenu" AndAlso Unquote(Query("menuitem")) = "exit dvd profiler" Then
-            Reply(Context, 200, "OK", String.Empty)
+            Dim Failure = RunFile(Field("file"))
+            If Failure Is Nothing Then Reply(Stream, 200, "OK", String.Empty) Else Reply(Stream, 500, Failure, String.Empty)
+        ElseIf Command = "triggermenu" AndAlso Field("menuitem") = "exit dvd profiler" Then
+            Reply(Stream, 200, "OK", String.Empty)
             Console.WriteLine("Exiting.")
             Return False
         Else
-            Reply(Context, 400, $"Unknown request {Request}", String.Empty)
+            Reply(Stream, 400, $"Unknown request {Request}", String.Empty)
         End If
         Return True
     End Function
@@ -81,14 +94,11 @@ Module Program
         Return If(Value, String.Empty).Trim.Trim(""""c)
     End Function
 
-    Private Sub Reply(Context As HttpListenerContext, Code As Integer, Reason As String, Body As String)
+    Private Sub Reply(Stream As Stream, Code As Integer, Reason As String, Body As String)
         Dim Bytes = Text.Encoding.UTF8.GetBytes(Body)
-        With Context.Response
-            .StatusCode = Code
-            .StatusDescription = Reason.Replace(vbCr, " ").Replace(vbLf, " ")
-            .ContentLength64 = Bytes.Length
-            .OutputStream.Write(Bytes, 0, Bytes.Length)
-            .Close()
-        End With
+        Dim Head = Text.Encoding.UTF8.GetBytes($"HTTP/1.1 {Code} {Reason.Replace(vbCr, " ").Replace(vbLf, " ")}{vbCrLf}" &
+                                              $"Content-Length: {Bytes.Length}{vbCrLf}Connection: close{vbCrLf}{vbCrLf}")
+        Stream.Write(Head, 0, Head.Length)
+        Stream.Write(Bytes, 0, Bytes.Length)
     End Sub
 End Module
