@@ -49,7 +49,6 @@ Public Class clsScheduler
                   ' skipped, not retried.
                   Item.NextEventDate = GetNextEventDate(Item)
                   Item.LastTimeRun = Now.ToString("G")
-                  AddHandler ProfilerStarted, AddressOf RunEvent
                   WaitForDvdProfiler(Item, Key)
                End If
             End If
@@ -176,6 +175,7 @@ Public Class clsScheduler
             Exit Sub
          End If
 
+         AddHandler ProfilerStarted, AddressOf RunEvent
          RaiseEvent ProfilerStarted(objEvent, EventID)
       Catch ex As Exception
          clsError.ShowError(ex)
