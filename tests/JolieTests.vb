@@ -36,14 +36,16 @@ Public Class JolieTests
 
     <Fact>
     Sub ExportWritesTheChosenTitles()
-        Dim Flagged = Path.Combine(Folder, "flagged.xml"), Filtered = Path.Combine(Folder, "all.xml"), LentOut = Path.Combine(Folder, "lent.xml")
+        Dim Flagged = Path.Combine(Folder, "flagged.xml"), Filtered = Path.Combine(Folder, "filtered.xml"), LentOut = Path.Combine(Folder, "lent.xml"), All = Path.Combine(Folder, "all.xml")
 
-        RunTasks(LogFile, "Task ""Lent out"" took", NewTask(eTaskType.Export, "Flagged", Flagged, "Flagged"),
-                 NewTask(eTaskType.Export, "Filtered", Filtered, "Filtered"), NewTask(eTaskType.Export, "Lent out", LentOut, "Lent out"))
+        RunTasks(LogFile, "Task ""All"" took", NewTask(eTaskType.Export, "Flagged", Flagged, "Flagged"),
+                 NewTask(eTaskType.Export, "Filtered", Filtered, "Filtered"), NewTask(eTaskType.Export, "Lent out", LentOut, "Lent out"),
+                 NewTask(eTaskType.Export, "All", All, "All"))
 
         Assert.Equal("Alien,Dune", Titles(Flagged))
         Assert.Equal("Alien,Blade Runner,Casablanca,Dune,Heat", Titles(Filtered))
         Assert.Equal("Heat", Titles(LentOut))
+        Assert.Equal("Alien,Blade Runner,Casablanca,Dune,Heat", Titles(All))
     End Sub
 
     <Fact>

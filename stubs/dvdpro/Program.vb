@@ -68,7 +68,7 @@ Module Program
             Dim Argument = Unquote(Line.Substring(Word.Length))
             Try
                 Select Case Word
-                    Case "CollectionType" : Selected = Collection.Elements("DVD").Where(Function(T) T.@CollectionType = Argument).ToList
+                    Case "CollectionType" : Selected = Collection.Elements("DVD").Where(Function(T) Argument = "All" OrElse T.@CollectionType = Argument).ToList
                     Case "ClearAllFilters" ' The stand-in keeps no filters.
                     Case "ExportXMLFiltered" : Export(If(Selected, Collection.Elements("DVD")), Argument)
                     Case "ExportXMLFlagged" : Export(Collection.Elements("DVD").Where(Function(T) T.@Flagged = "True"), Argument)
