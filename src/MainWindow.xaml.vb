@@ -474,6 +474,7 @@ Partial Public Class MainWindow
                     objReg.DeleteValue(strName)
                 End If
             End If
+            objReg.Close()
         Catch ex As Exception
             clsError.ShowError(ex)
         End Try

@@ -41,7 +41,9 @@ Public Class clsScheduler
             Dim Item As clsEvent = clsCommon.GetDictValue(idx)
             Dim Key As Guid = clsCommon.GetDictKey(idx)
 
-            If Item.NextEventDate = Now.Date AndAlso Item.RepeatType <> clsCommon.eRepeatType.OnDemand Then
+            ' A date missed while the program was not running fires on the next run. Year 1 marks a
+            ' Once event that has already fired.
+            If Item.NextEventDate <= Now.Date AndAlso Item.NextEventDate > Date.MinValue AndAlso Item.RepeatType <> clsCommon.eRepeatType.OnDemand Then
                ' An event whose time has already passed today fires on the next poll.
                If Item.EventTime <= TimeOfDay Then
                   ' The date is advanced before waiting, so later polls don't fire the same event
@@ -64,7 +66,7 @@ Public Class clsScheduler
       Try
          Select Case objEvent.RepeatType
             Case clsCommon.eRepeatType.Once
-               ' Year 1 never equals Now.Date, so the event cannot fire again.
+               ' Year 1 is never due, so the event cannot fire again.
                NextDate = New DateTime(1, 1, 1)
             Case clsCommon.eRepeatType.Day
                NextDate = DateAdd(DateInterval.Day, objEvent.RepeatOccurence, Now.Date)
@@ -111,6 +113,7 @@ Public Class clsScheduler
          Await Task.Run(
          Sub()
             While True
+               m_token.ThrowIfCancellationRequested()
                CheckWaitingEvents()
                Thread.Sleep(2000)
             End While

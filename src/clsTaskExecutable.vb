@@ -94,7 +94,7 @@ Public Class clsTaskExecutable
 
                 ' Start does not wait for the program, so a result of 0 means it launched, not
                 ' that it finished.
-                Process.Start(ProcessInfo)
+                Process.Start(ProcessInfo)?.Dispose()
 
             Else
                 r = -1

@@ -9,12 +9,16 @@ Public Class clsTaskList
     Private Shared m_Executor As iExecutorInterface
     Private Shared m_Running As Boolean
     Private Shared m_RunningTask As clsTask
-    Private Shared m_TasksToRun As New Dictionary(Of Guid, clsTask)
+    ''' <summary>
+    ''' Keyed by TaskID and kept in the order the tasks were added. AddTask, TaskFinished and the
+    ''' timer run on different threads, so the queue and m_Running change only under its lock.
+    ''' </summary>
+    Private Shared m_TasksToRun As New Specialized.OrderedDictionary
     Private Shared StartTime As DateTime
     Private Shared WithEvents Timer1 As New Timers.Timer
 
 
-    Public Shared ReadOnly Property TasksWaiting As Dictionary(Of Guid, clsTask)
+    Public Shared ReadOnly Property TasksWaiting As Specialized.OrderedDictionary
         Get
             Return m_TasksToRun
         End Get
@@ -26,15 +30,20 @@ Public Class clsTaskList
         ' Add the task to the end of the queue
 
         Try
-            ' A TaskID that is already queued is not added twice.
-            If Not m_TasksToRun.ContainsKey(Task.TaskID) Then m_TasksToRun.Add(Task.TaskID, Task)
-            Bugger.Print($"Task {Task.TaskDescription} added. {m_TasksToRun.Count} tasks.")
-
-            ' If we're not running a task then do run it (otherwise TaskFinished will call RunTask)
-            If Not m_Running Then
+            Dim StartRun As Boolean
+            SyncLock m_TasksToRun
+                ' A TaskID that is already queued is not added twice.
+                If Not m_TasksToRun.Contains(Task.TaskID) Then m_TasksToRun.Add(Task.TaskID, Task)
+                Bugger.Print($"Task {Task.TaskDescription} added. {m_TasksToRun.Count} tasks.")
                 ' Set before RunTask so that a second AddTask made during startup does not start a
                 ' parallel run.
+                StartRun = Not m_Running
                 m_Running = True
+            End SyncLock
+
+            ' If we're not running a task then do run it (otherwise TaskFinished will call RunTask).
+            ' RunTask raises TaskStatus, which waits for the UI thread, so it runs outside the lock.
+            If StartRun Then
                 Bugger.Print("Run")
                 RunTask()
             End If
@@ -47,7 +56,7 @@ Public Class clsTaskList
 
     Private Shared Sub ListSkippedTasks()
         Try
-            For Each T In m_TasksToRun.Values
+            For Each T As clsTask In m_TasksToRun.Values
                 clsLogger.Log($"Task ""{T.TaskDescription}"" did not run because a previous task failed.", True)
             Next
             If m_TasksToRun.Count > 0 Then clsLogger.Log(String.Empty, False)
@@ -72,24 +81,29 @@ Public Class clsTaskList
             ' Check for failure and report it
             If Result Then
                 clsLogger.Log($"Task ""{Task.TaskDescription}"" FAILED: {m_Executor.ErrorDescription}{vbCrLf}", True)
-                m_TasksToRun.Remove(Task.TaskID)
-                ' The skipped tasks are listed and the queue is cleared 500 ms later on the timer
-                ' thread, after the Failed status has been raised.
+                SyncLock m_TasksToRun
+                    m_TasksToRun.Remove(Task.TaskID)
+                End SyncLock
+                ' The skipped tasks are listed, the queue is cleared and the running flag is reset
+                ' 500 ms later on the timer thread, after the Failed status has been raised.
                 Timer1.Interval = 500
                 Timer1.Start()
                 RaiseEvent TaskStatus(Task, "Failed")
-                m_Running = False
             Else
                 Dim Elapsed = Now - StartTime
                 clsLogger.Log($"Task ""{Task.TaskDescription}"" took {clsCommon.FormatElapsed(Elapsed)}{vbCrLf}", True)
                 ' Remove the task we just finished
-                m_TasksToRun.Remove(m_RunningTask.TaskID)
-                If m_TasksToRun.Count > 0 Then
+                Dim RunNext As Boolean
+                SyncLock m_TasksToRun
+                    m_TasksToRun.Remove(m_RunningTask.TaskID)
+                    RunNext = m_TasksToRun.Count > 0
+                    m_Running = RunNext
+                End SyncLock
+                If RunNext Then
                     RunTask()
                 Else
                     ' A Nothing status tells listeners that the queue has emptied.
                     RaiseEvent TaskStatus(m_RunningTask, Nothing)
-                    m_Running = False
                 End If
             End If
         Catch ex As Exception
@@ -103,8 +117,11 @@ Public Class clsTaskList
     ''' </summary>
     Private Shared Sub Timer1_Elapsed(sender As Object, e As Timers.ElapsedEventArgs) Handles Timer1.Elapsed
         Timer1.Stop()
-        ListSkippedTasks()
-        m_TasksToRun.Clear()
+        SyncLock m_TasksToRun
+            ListSkippedTasks()
+            m_TasksToRun.Clear()
+            m_Running = False
+        End SyncLock
     End Sub
 
 
@@ -116,7 +133,10 @@ Public Class clsTaskList
 
         Try
             ' Move the task from the queue to the running queue
-            Dim Task = m_TasksToRun.Values(0)
+            Dim Task As clsTask
+            SyncLock m_TasksToRun
+                Task = m_TasksToRun(0)
+            End SyncLock
             RaiseEvent TaskStatus(Task, "is running.")
             m_RunningTask = Task
             m_Executor = clsCommon.GetExecutor(Task.TaskType)

@@ -87,21 +87,21 @@ Public Class clsUpdate
                 Return False
             End Try
 
-            Dim sr As New StreamReader(VersionStream)
-
-            Do While sr.Peek() >= 0
-                ' Split with no arguments splits on whitespace, so a name containing spaces, or a
-                ' double space, gives a field count other than 2 and the line is skipped.
-                Dim line = sr.ReadLine.Split
-                If line.Count = 2 Then
-                    ' A repeated name makes Add throw. The error is shown and the lines after it
-                    ' are not read.
-                    dict.Add(line(0), line(1))
-                    Exists = True
-                End If
-            Loop
-            ' Closing frees the connection for the next check.
-            sr.Close()
+            ' Closing the reader at End Using, also when Add throws, frees the connection for the
+            ' next check.
+            Using sr As New StreamReader(VersionStream)
+                Do While sr.Peek() >= 0
+                    ' Split with no arguments splits on whitespace, so a name containing spaces, or a
+                    ' double space, gives a field count other than 2 and the line is skipped.
+                    Dim line = sr.ReadLine.Split
+                    If line.Count = 2 Then
+                        ' A repeated name makes Add throw. The error is shown and the lines after it
+                        ' are not read.
+                        dict.Add(line(0), line(1))
+                        Exists = True
+                    End If
+                Loop
+            End Using
         Catch ex As Exception
             clsError.ShowError(ex)
         End Try

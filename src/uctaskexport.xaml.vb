@@ -130,7 +130,8 @@ Public Class ucTaskExport
                     cboCollection.SelectedIndex = 0
                 End If
             Else
-                Debugger.Break()
+                ' The Catch reports the plugin's error text.
+                Throw New Exception(tcpres.Description)
             End If
         Catch ex As Exception
             clsError.ShowError(ex)

@@ -19,9 +19,9 @@ Public Class ucTaskSleep
             Return intSeconds.Value.ToString()
         End Get
         Set(value As String)
-            ' CInt throws on empty or non-numeric text, so the stored value must be a whole
-            ' number.
-            intSeconds.Value = CInt(value)
+            ' Empty text, as the getter gives for an empty spin box, leaves the box empty. CInt
+            ' throws on non-numeric text, so any other stored value must be a whole number.
+            If value <> String.Empty Then intSeconds.Value = CInt(value)
 
         End Set
     End Property

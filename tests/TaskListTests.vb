@@ -39,18 +39,21 @@ Public Class TaskListTests
 
     ''' <summary>
     ''' The scheduler adds an event's tasks 200 ms apart, so a task can arrive while the second
-    ''' one runs: it must wait, and the running task must not start again.
+    ''' one runs: it must wait behind the tasks queued before it, and the running task must not
+    ''' start again.
     ''' </summary>
     <Fact>
     Sub TaskAddedWhileTheNextRunsWaitsForIt()
         Dim LogFile = StartLog()
-        clsTaskList.AddTask(NewTask(eTaskType.Sleep, "First", "0"))
+        clsTaskList.AddTask(NewTask(eTaskType.Sleep, "First", "1"))
         clsTaskList.AddTask(NewTask(eTaskType.Sleep, "Second", "1"))
+        clsTaskList.AddTask(NewTask(eTaskType.Sleep, "Third", "0"))
         Assert.True(WaitFor(Function() ReadLog(LogFile).Contains("Running task ""Second""")))
 
-        Dim Log = RunTasks(LogFile, "Task ""Third"" took", NewTask(eTaskType.Sleep, "Third", "0"))
+        Dim Log = RunTasks(LogFile, "Task ""Fourth"" took", NewTask(eTaskType.Sleep, "Fourth", "0"))
 
         Assert.Equal(1, Log.Split({"Running task ""Second"""}, StringSplitOptions.None).Length - 1)
         Assert.True(Log.IndexOf("Task ""Second"" took") < Log.IndexOf("Running task ""Third"""))
+        Assert.True(Log.IndexOf("Task ""Third"" took") < Log.IndexOf("Running task ""Fourth"""))
     End Sub
 End Class
