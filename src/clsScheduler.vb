@@ -11,6 +11,7 @@ Public Class clsScheduler
    Shared m_cts As CancellationTokenSource
    Shared m_DividerDate As Date
    Shared m_token As CancellationToken
+   Shared m_EventsLock As New Object
 
    Public Shared Sub StartScheduling()
       m_cts = New CancellationTokenSource
@@ -34,27 +35,30 @@ Public Class clsScheduler
             clsLogger.Log($"***** {Now.ToString("dddd")} {Now.ToString("d")} *****{vbCrLf}", False)
          End If
 
-         Dim TotalEvents As Integer = clsCommon.NumDictEntries() - 1
-         ' Walks backwards because RunEvent can run synchronously inside this loop when dvdpro is
-         ' already up. It may remove a Once entry, which leaves the lower indices unchanged.
-         For idx As Integer = TotalEvents To 0 Step -1
-            Dim Item As clsEvent = clsCommon.GetDictValue(idx)
-            Dim Key As Guid = clsCommon.GetDictKey(idx)
+         SyncLock m_EventsLock
+            Dim TotalEvents As Integer = clsCommon.NumDictEntries() - 1
+            ' Walks backwards because RunEvent can run synchronously inside this loop when dvdpro is
+            ' already up. It may remove a Once entry, which leaves the lower indices unchanged. A
+            ' RunEvent on another thread, after DVD Profiler started, waits until the walk is done.
+            For idx As Integer = TotalEvents To 0 Step -1
+               Dim Item As clsEvent = clsCommon.GetDictValue(idx)
+               Dim Key As Guid = clsCommon.GetDictKey(idx)
 
-            ' A date missed while the program was not running fires on the next run. Year 1 marks a
-            ' Once event that has already fired.
-            If Item.NextEventDate <= Now.Date AndAlso Item.NextEventDate > Date.MinValue AndAlso Item.RepeatType <> clsCommon.eRepeatType.OnDemand Then
-               ' An event whose time has already passed today fires on the next poll.
-               If Item.EventTime <= TimeOfDay Then
-                  ' The date is advanced before waiting, so later polls don't fire the same event
-                  ' again while DVD Profiler starts. If the HTTPJolie check fails, the run is
-                  ' skipped, not retried.
-                  Item.NextEventDate = GetNextEventDate(Item)
-                  Item.LastTimeRun = Now.ToString("G")
-                  WaitForDvdProfiler(Item, Key)
+               ' A date missed while the program was not running fires on the next run. Year 1 marks a
+               ' Once event that has already fired.
+               If Item.NextEventDate <= Now.Date AndAlso Item.NextEventDate > Date.MinValue AndAlso Item.RepeatType <> clsCommon.eRepeatType.OnDemand Then
+                  ' An event whose time has already passed today fires on the next poll.
+                  If Item.EventTime <= TimeOfDay Then
+                     ' The date is advanced before waiting, so later polls don't fire the same event
+                     ' again while DVD Profiler starts. If the HTTPJolie check fails, the run is
+                     ' skipped, not retried.
+                     Item.NextEventDate = GetNextEventDate(Item)
+                     Item.LastTimeRun = Now.ToString("G")
+                     WaitForDvdProfiler(Item, Key)
+                  End If
                End If
-            End If
-         Next
+            Next
+         End SyncLock
       Catch ex As Exception
          clsError.ShowError(ex)
       End Try
@@ -101,7 +105,9 @@ Public Class clsScheduler
          ' If not "Run each xxx" remove from dict
          If objEvent.RepeatType = clsCommon.eRepeatType.Once Then
             ' Only Once events are dropped. Repeating ones stay with their advanced date.
-            clsCommon.RemoveDictEntry(EventID)
+            SyncLock m_EventsLock
+               clsCommon.RemoveDictEntry(EventID)
+            End SyncLock
          End If
       Catch ex As Exception
          clsError.ShowError(ex)
