@@ -247,7 +247,7 @@ Partial Public Class MainWindow
         Try
             If My.Computer.Keyboard.CtrlKeyDown Then
                 Dim index As Integer = lstEvents.SelectedIndex
-                Bugger.Print(String.Format("CurrentIndex is {0}", index))
+                Debug.Print(String.Format("CurrentIndex is {0}", index))
                 If e.Key = Key.Up Then
                     If clsCommon.MoveUp(lstEvents.SelectedIndex) Then index = index - 1
                     ListEvents()
@@ -296,7 +296,7 @@ Partial Public Class MainWindow
                 e.Cancel = True
             ElseIf m_OkToClose OrElse My.Computer.Keyboard.ShiftKeyDown Then
                 ' Save current configuration
-                Bugger.Print(String.Format("TasksWaiting on closing = {0}", clsTaskList.TasksWaiting.Count))
+                Debug.Print(String.Format("TasksWaiting on closing = {0}", clsTaskList.TasksWaiting.Count))
                 ' The confirmation appears only when more than one task is waiting. With one or
                 ' none the window closes without asking. Cancel in the prompt keeps the window
                 ' open.

@@ -17,7 +17,7 @@ Public Class clsScheduler
       m_cts = New CancellationTokenSource
       m_token = m_cts.Token
       m_DividerDate = Now.Date
-      Bugger.Print($"StartScheduling")
+      Debug.Print($"StartScheduling")
       Schedule()
    End Sub
 
@@ -125,7 +125,7 @@ Public Class clsScheduler
             End While
          End Sub)
       Catch ex As OperationCanceledException
-         Bugger.Print("Scheduler aborted")
+         Debug.Print("Scheduler aborted")
       Catch ex As Exception
          clsError.ShowError(ex)
       End Try
@@ -140,7 +140,7 @@ Public Class clsScheduler
          ' Do we start DVD Profiler
          Dim objTask = New clsTask(clsCommon.eTaskType.Undefined)
          If Processes.Count = 0 Then
-            Bugger.Print("Starting DVD Profiler")
+            Debug.Print("Starting DVD Profiler")
             RaiseEvent TaskStatus(objTask, "Waiting for DVD Profiler to start")
             clsLogger.Log($"Starting DVD Profiler.{vbCrLf}")
 
@@ -151,12 +151,12 @@ Public Class clsScheduler
             Await Task.Run(
             Sub()
                Do
-                  Bugger.Print($"{Now}: Waiting for dvdpro")
+                  Debug.Print($"{Now}: Waiting for dvdpro")
                   Processes = Process.GetProcessesByName("dvdpro")
                   System.Threading.Thread.Sleep(2000)
                Loop Until Processes.Count > 0
 
-               Bugger.Print("dvdpro found. Waiting for HTTPJolie.")
+               Debug.Print("dvdpro found. Waiting for HTTPJolie.")
 
                ' Waits for the main window with no timeout.
                AutoIt.AutoItX.WinWaitActive("[CLASS:TfrmMain]")
@@ -164,17 +164,17 @@ Public Class clsScheduler
          End If
 
          ' Check HTTPJolie first
-         Bugger.Print("Checking HTTPJolie")
+         Debug.Print("Checking HTTPJolie")
 
          Dim JolVer As Version = clsJolie.Ping
          Dim ErrorText As String = String.Empty
          ' Ping yields 0.0 when there is no contact. Versions below 1.75 are also rejected, and no
          ' tasks are queued.
          If JolVer = New Version(0, 0) Then
-            Bugger.Print("No contact with HTTPJolie")
+            Debug.Print("No contact with HTTPJolie")
             ErrorText = "No contact with HTTPJolie!"
          ElseIf JolVer < New Version(1, 75) Then
-            Bugger.Print("HTTPJolie OK")
+            Debug.Print("HTTPJolie OK")
             ErrorText = $"HTTPJolie is version {JolVer}. This program needs version 1.75 or later!"
          End If
 

@@ -34,7 +34,7 @@ Public Class clsTaskList
             SyncLock m_TasksToRun
                 ' A TaskID that is already queued is not added twice.
                 If Not m_TasksToRun.Contains(Task.TaskID) Then m_TasksToRun.Add(Task.TaskID, Task)
-                Bugger.Print($"Task {Task.TaskDescription} added. {m_TasksToRun.Count} tasks.")
+                Debug.Print($"Task {Task.TaskDescription} added. {m_TasksToRun.Count} tasks.")
                 ' Set before RunTask so that a second AddTask made during startup does not start a
                 ' parallel run.
                 StartRun = Not m_Running
@@ -44,7 +44,7 @@ Public Class clsTaskList
             ' If we're not running a task then do run it (otherwise TaskFinished will call RunTask).
             ' RunTask raises TaskStatus, which waits for the UI thread, so it runs outside the lock.
             If StartRun Then
-                Bugger.Print("Run")
+                Debug.Print("Run")
                 RunTask()
             End If
         Catch ex As Exception
@@ -76,7 +76,7 @@ Public Class clsTaskList
             ' Set the currently running task as available for another run
             Dim Task = m_RunningTask
             RemoveHandler m_Executor.TaskFinished, AddressOf TaskFinished
-            Bugger.Print($"{Task.TaskDescription} finished")
+            Debug.Print($"{Task.TaskDescription} finished")
 
             ' Check for failure and report it
             If Result Then
@@ -146,8 +146,8 @@ Public Class clsTaskList
                 .TaskSubData = Task.TaskSubData
                 .TaskDescription = Task.TaskDescription
             End With
-            Bugger.Print($"Task {Task.TaskDescription} about to start")
-            Bugger.Print($"# of TasksToRun = {m_TasksToRun.Count}")
+            Debug.Print($"Task {Task.TaskDescription} about to start")
+            Debug.Print($"# of TasksToRun = {m_TasksToRun.Count}")
             clsLogger.Log($"Running task ""{Task.TaskDescription}"".", True)
 
             StartTime = Now

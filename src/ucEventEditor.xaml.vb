@@ -60,11 +60,11 @@ Partial Public Class ucEventEditor
     Public Sub AddOrUpdateTask(Task As clsTask)
         Try
             Dim ThisTaskExists As Boolean = False
-            Bugger.Print($"Updating task {Task.TaskDescription}: Task ID {Task.TaskID}")
+            Debug.Print($"Updating task {Task.TaskDescription}: Task ID {Task.TaskID}")
             For I As Integer = 0 To m_Event.Tasks.Count - 1
                 Dim tsk As clsTask = m_Event.Tasks(I)
 
-                Bugger.Print($"TestTask ID {tsk.TaskID}")
+                Debug.Print($"TestTask ID {tsk.TaskID}")
 
                 ' Tasks are matched on TaskID, and only the first match is replaced, so an edited
                 ' task keeps its place; an unknown ID is appended at the end.
