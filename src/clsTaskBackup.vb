@@ -83,9 +83,9 @@ Public Class clsTaskBackup
                 Dim BackupRequestFile As String = IO.Path.Combine(IO.Path.GetTempPath, "DpBackup.txt")
                 IO.File.WriteAllText(BackupRequestFile, $"Backup ""{IO.Path.Combine(m_TaskData, m_TaskSubData)}""")
 
-                Dim argresult As TCPResult = clsJolie.GetResult($"?cmd=""run""&file=""{BackupRequestFile}""")
-                If Not argresult.HTTPResult = "200" Then
-                    m_Error = argresult.Description
+                Dim JolieResult As TCPResult = clsJolie.GetResult($"?cmd=""run""&file=""{BackupRequestFile}""")
+                If Not JolieResult.HTTPResult = "200" Then
+                    m_Error = JolieResult.Description
                     r = -1
                 End If
 

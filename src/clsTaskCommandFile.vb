@@ -78,9 +78,9 @@ Public Class clsTaskCommandFile
             If System.IO.File.Exists(m_TaskData) Then
                 m_Error = String.Empty
 
-                Dim argresult As TCPResult = clsJolie.GetResult($"?cmd=""run""&file=""{m_TaskData}""")
-                If Not argresult.HTTPResult = "200" Then
-                    m_Error = argresult.Description
+                Dim JolieResult As TCPResult = clsJolie.GetResult($"?cmd=""run""&file=""{m_TaskData}""")
+                If Not JolieResult.HTTPResult = "200" Then
+                    m_Error = JolieResult.Description
                     r = -1
                 End If
             Else

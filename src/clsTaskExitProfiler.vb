@@ -81,9 +81,9 @@ Public Class clsTaskExitProfiler
 
             ' Success is only an HTTPResult of exactly "200"; any other status fails with the
             ' plugin's description text.
-            Dim argresult As TCPResult = clsJolie.GetResult($"?cmd=""triggermenu""&form=""main""&menu=""mainform""&menupath=""file""&menuitem=""exit dvd profiler""")
-            If Not argresult.HTTPResult = "200" Then
-                m_Error = argresult.Description
+            Dim JolieResult As TCPResult = clsJolie.GetResult($"?cmd=""triggermenu""&form=""main""&menu=""mainform""&menupath=""file""&menuitem=""exit dvd profiler""")
+            If Not JolieResult.HTTPResult = "200" Then
+                m_Error = JolieResult.Description
                 r = -1
             End If
 

@@ -85,36 +85,36 @@ Public Class clsTaskExport
 
                 ' The upload task writes the same temp file name, so an export and an upload must
                 ' not run at the same time.
-                Dim BackupRequestFile As String = IO.Path.Combine(IO.Path.GetTempPath, "DpBackup.txt")
+                Dim ExportRequestFile As String = IO.Path.Combine(IO.Path.GetTempPath, "DpBackup.txt")
 
-                Dim BackupRequest As String
+                Dim ExportRequest As String
                 Select Case m_TaskSubData
-                    Case "Flagged" : BackupRequest = $"ExportXMLFlagged ""{m_TaskData}"""
-                    Case "Filtered" : BackupRequest = $"ExportXMLFiltered ""{m_TaskData}"""
+                    Case "Flagged" : ExportRequest = $"ExportXMLFlagged ""{m_TaskData}"""
+                    Case "Filtered" : ExportRequest = $"ExportXMLFiltered ""{m_TaskData}"""
                     ' Any other value is taken as a collection type. Filters are cleared so the
                     ' filtered export covers that whole type.
-                    Case Else : BackupRequest = $"CollectionType ""{m_TaskSubData}""{vbCrLf}" &
+                    Case Else : ExportRequest = $"CollectionType ""{m_TaskSubData}""{vbCrLf}" &
                                                 $"ClearAllFilters{vbCrLf}" &
                                                 $"ExportXMLFiltered ""{m_TaskData}"""
 
                 End Select
 
-                IO.File.WriteAllText(BackupRequestFile, BackupRequest)
+                IO.File.WriteAllText(ExportRequestFile, ExportRequest)
 
-                Dim argresult As TCPResult = clsJolie.GetResult($"?cmd=""run""&file=""{BackupRequestFile}""")
-                If Not argresult.HTTPResult = "200" Then
-                    m_Error = argresult.Description
+                Dim JolieResult As TCPResult = clsJolie.GetResult($"?cmd=""run""&file=""{ExportRequestFile}""")
+                If Not JolieResult.HTTPResult = "200" Then
+                    m_Error = JolieResult.Description
                     r = -1
                 End If
 
                 ' Deleted only after the plugin call has returned.
-                System.IO.File.Delete(BackupRequestFile)
+                System.IO.File.Delete(ExportRequestFile)
 
                 'Check for empty XML
-                Dim argfiinfo As FileInfo = New FileInfo(m_TaskData)
+                Dim ExportFile As FileInfo = New FileInfo(m_TaskData)
                 ' The size check runs even after a failed plugin call, and its text then replaces
                 ' the plugin's error. Files under 120 bytes count as an empty export.
-                If argfiinfo.Length < 120 Then
+                If ExportFile.Length < 120 Then
                     r = -1
                     m_Error = "Empty export"
                 End If

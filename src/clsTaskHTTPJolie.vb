@@ -77,11 +77,11 @@ Public Class clsTaskHTTPJolie
         Try
             m_Error = String.Empty
 
-            Dim argresult As TCPResult = clsJolie.GetResult(m_TaskData)
+            Dim JolieResult As TCPResult = clsJolie.GetResult(m_TaskData)
             ' Any status other than the exact string "200" is a failure carrying the plugin's
             ' description.
-            If Not argresult.HTTPResult = "200" Then
-                m_Error = argresult.Description
+            If Not JolieResult.HTTPResult = "200" Then
+                m_Error = JolieResult.Description
                 r = -1
             End If
 

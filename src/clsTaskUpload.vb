@@ -88,9 +88,9 @@ Public Class clsTaskUpload
 
             ' The plugin reads the request from this file, so it has to exist until the call
             ' returns.
-            Dim argresult As TCPResult = clsJolie.GetResult($"?cmd=""run""&file=""{UploadRequestFile}""")
-            If Not argresult.HTTPResult = "200" Then
-                m_Error = argresult.Description
+            Dim JolieResult As TCPResult = clsJolie.GetResult($"?cmd=""run""&file=""{UploadRequestFile}""")
+            If Not JolieResult.HTTPResult = "200" Then
+                m_Error = JolieResult.Description
                 r = -1
             End If
 

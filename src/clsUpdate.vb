@@ -93,11 +93,11 @@ Public Class clsUpdate
                 Do While sr.Peek() >= 0
                     ' Split with no arguments splits on whitespace, so a name containing spaces, or a
                     ' double space, gives a field count other than 2 and the line is skipped.
-                    Dim line = sr.ReadLine.Split
-                    If line.Count = 2 Then
+                    Dim Fields = sr.ReadLine.Split
+                    If Fields.Count = 2 Then
                         ' A repeated name makes Add throw. The error is shown and the lines after it
                         ' are not read.
-                        dict.Add(line(0), line(1))
+                        dict.Add(Fields(0), Fields(1))
                         Exists = True
                     End If
                 Loop

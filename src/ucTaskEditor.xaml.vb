@@ -43,13 +43,13 @@ Partial Public Class ucTaskEditor
             ' The type of an existing task cannot be changed.
             grdTask.IsEnabled = False
 
-            Dim O As iGuiInterface = clsCommon.GetGui(Task.TaskType)
-            O.TaskID = Task.TaskID
-            O.TaskData = Task.TaskData
-            O.TaskSubData = Task.TaskSubData
-            O.TaskDescription = Task.TaskDescription
+            Dim Gui As iGuiInterface = clsCommon.GetGui(Task.TaskType)
+            Gui.TaskID = Task.TaskID
+            Gui.TaskData = Task.TaskData
+            Gui.TaskSubData = Task.TaskSubData
+            Gui.TaskDescription = Task.TaskDescription
 
-            brdSelected.Child = O
+            brdSelected.Child = Gui
 
         Catch ex As Exception
             clsError.ShowError(ex)
