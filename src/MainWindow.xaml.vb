@@ -22,11 +22,7 @@ Partial Public Class MainWindow
     Private m_OkToClose As Boolean
     Private m_ProfilerWasStarted As Boolean
 
-    ''' <summary>
-    ''' Declared without a type, so it holds a boxed TimeSpan of 200 ms and must be cast back with
-    ''' CType wherever it is assigned to the timer interval.
-    ''' </summary>
-    Private m_timerInterval = New TimeSpan(0, 0, 0, 0, 200)
+    Private m_timerInterval As New TimeSpan(0, 0, 0, 0, 200)
 
     Private WithEvents timer As New System.Windows.Threading.DispatcherTimer
 
@@ -65,15 +61,13 @@ Partial Public Class MainWindow
     ''' <summary>
     ''' The run is deferred to the timer rather than done here. RunEvent reads
     ''' lstEvents.SelectedItem again when the tick fires, so the event that runs is the one selected
-    ''' at that moment, not objEvent.
+    ''' at that moment, not at the click.
     ''' </summary>
     Private Sub cmnuRun_Click(sender As Object, e As RoutedEventArgs) Handles cmnuRun.Click
         Try
             If lstEvents.SelectedIndex >= 0 Then
-                Dim objEvent As clsEvent = CType(CType(lstEvents.SelectedItem, Controls.ListBoxItem).Tag, clsEvent)
-
                 ctxMenu.IsOpen = False
-                timer.Interval = CType(m_timerInterval, TimeSpan)
+                timer.Interval = m_timerInterval
                 timer.Tag = Nothing
                 timer.Start()
             End If

@@ -30,7 +30,7 @@ Partial Public Class ucEventEditor
 
     Public Sub AddEvent()
         Try
-            m_Event = New DvdpScheduler3.clsEvent
+            m_Event = New clsEvent
 
             ' Nothing here is the rule Cancel relies on: a new event that is cancelled comes back
             ' as Nothing.
@@ -93,15 +93,15 @@ Partial Public Class ucEventEditor
             m_Event = objEvent
             ' The snapshot is taken before any field is read or changed, so Cancel can hand back
             ' the event as it stood on entry.
-            m_OriginalEvent = CType(m_Event.Copy(), clsEvent)
+            m_OriginalEvent = m_Event.Copy()
 
-            DatePic.Value = CDate(objEvent.NextEventDate)
+            DatePic.Value = objEvent.NextEventDate
 
-            TimePic.Value = CDate(objEvent.EventTime)
+            TimePic.Value = objEvent.EventTime
 
             txtDescription.Text = objEvent.EventName
 
-            intRunEvery.Value = CInt(objEvent.RepeatOccurence)
+            intRunEvery.Value = objEvent.RepeatOccurence
 
             ' The combo's item order must match the eRepeatType values, because the index is
             ' stored as the repeat type and read back the same way in BuildEvent.

@@ -102,10 +102,6 @@ Partial Public Class ucTaskEditor
                 ' task types in the same order.
                 Dim TE As iExecutorInterface = clsCommon.TypeExecutors(grdTask.SelectedIndex)
                 m_Task = New clsTask(TE.TaskType)
-                Dim EXEC As iExecutorInterface = clsCommon.GetExecutor(m_Task.TaskType)
-                EXEC.TaskData = String.Empty
-                EXEC.TaskSubData = String.Empty
-                EXEC.TaskDescription = String.Empty
                 Dim TG As iGuiInterface = clsCommon.GetGui(m_Task.TaskType)
                 TG.TaskID = m_Task.TaskID
 
