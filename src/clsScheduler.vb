@@ -17,7 +17,7 @@ Public Class clsScheduler
       m_cts = New CancellationTokenSource
       m_token = m_cts.Token
       m_DividerDate = Now.Date
-      Debug.Print($"StartScheduling")
+      Debug.Print("StartScheduling")
       Schedule()
    End Sub
 
@@ -71,7 +71,7 @@ Public Class clsScheduler
          Select Case objEvent.RepeatType
             Case clsCommon.eRepeatType.Once
                ' Year 1 is never due, so the event cannot fire again.
-               NextDate = New DateTime(1, 1, 1)
+               NextDate = Date.MinValue
             Case clsCommon.eRepeatType.Day
                NextDate = DateAdd(DateInterval.Day, objEvent.RepeatOccurence, Now.Date)
             Case clsCommon.eRepeatType.Week
@@ -82,7 +82,7 @@ Public Class clsScheduler
                ' day of February.
                NextDate = DateAdd(DateInterval.Month, objEvent.RepeatOccurence, Now.Date)
             Case clsCommon.eRepeatType.OnDemand
-               NextDate = New Date(1, 1, 1)
+               NextDate = Date.MinValue
             Case Else
                Throw New Exception($"Unexpected repeattype {objEvent.RepeatType}")
          End Select

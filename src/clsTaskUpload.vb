@@ -81,7 +81,7 @@ Public Class clsTaskUpload
             ' Same temp file as the export task, so an upload and an export must not overlap.
             Dim UploadRequestFile As String = IO.Path.Combine(IO.Path.GetTempPath, "DpBackup.txt")
 
-            Dim UploadRequest As String = $"DVDProfilerOnlineSync Upload"
+            Dim UploadRequest As String = "DVDProfilerOnlineSync Upload"
 
             ' WriteAllText overwrites any request file left in the temp folder.
             IO.File.WriteAllText(UploadRequestFile, UploadRequest)

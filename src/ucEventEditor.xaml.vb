@@ -41,7 +41,7 @@ Partial Public Class ucEventEditor
             ' Tomorrow at midnight, e.g. if it is now 14:30 on the 5th, this gives 00:00 on the
             ' 6th.
             DatePic.Value = DateAdd(DateInterval.Day, 1, Now()).Date
-            TimePic.Value = New Date(1, 1, 1, 0, 0, 0)
+            TimePic.Value = Date.MinValue
 
             m_Event.ID = Guid.NewGuid
             m_Event.Tasks = New List(Of clsTask)
@@ -113,7 +113,7 @@ Partial Public Class ucEventEditor
 
             ' A last run later than 1/1/0001 00:00 means the event has run at least once; that
             ' minimum value marks never run.
-            If DateTime.Compare(objEvent.LastTimeRun, New Date(1, 1, 1, 0, 0, 0)) > 0 Then
+            If DateTime.Compare(objEvent.LastTimeRun, Date.MinValue) > 0 Then
                 brdLastRun.Visibility = Visibility.Visible
                 txtLastRun.Text = $"Latest scheduled run was {objEvent.LastTimeRun.ToString("G")}"
             Else
@@ -158,7 +158,7 @@ Partial Public Class ucEventEditor
                 .RepeatType = CType(cboInterval.SelectedIndex, clsCommon.eRepeatType)
                 ' Saving always resets the last run to 1/1/0001 00:00, the value EditEvent reads
                 ' as never run, so the last-run banner is hidden when the event is edited again.
-                .LastTimeRun = New DateTime(1, 1, 1)
+                .LastTimeRun = Date.MinValue
                 ' The new event takes the same task list object, so task edits made in this panel
                 ' carry over.
                 .Tasks = m_Event.Tasks

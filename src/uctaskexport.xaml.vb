@@ -104,8 +104,7 @@ Public Class ucTaskExport
         Try
             ' The request reads ?cmd="getdata"&item="customcollections", with each value in double
             ' quotes.
-            Dim tcpres As TCPResult = clsJolie.GetResult("?cmd=" & ChrW(34) & "getdata" & ChrW(34) &
-                    "&item=" & ChrW(34) & "customcollections" & ChrW(34))
+            Dim tcpres As TCPResult = clsJolie.GetResult("?cmd=""getdata""&item=""customcollections""")
             If tcpres.HTTPResult = "200" Then
                 Dim xml = New Xml.XmlDocument
                 xml.LoadXml(tcpres.RawData)
