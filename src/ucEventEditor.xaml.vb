@@ -46,7 +46,7 @@ Partial Public Class ucEventEditor
             m_Event.ID = Guid.NewGuid
             m_Event.Tasks = New List(Of clsTask)
 
-            cboInterval.SelectedIndex = 1
+            cboInterval.SelectedIndex = Day
 
             intRunEvery.Value = 1
             brdLastRun.Visibility = Visibility.Collapsed
@@ -178,15 +178,15 @@ Partial Public Class ucEventEditor
                 spRunAt.Visibility = Visibility.Visible
                 tbRunsOnly.Visibility = Visibility.Collapsed
 
-                ' Both panels are shown first, then these cases hide them: index 4 hides the
-                ' repeat count and the run time, and index 0 hides only the repeat count.
+                ' Both panels are shown first, then these cases hide them: OnDemand hides the
+                ' repeat count and the run time, and Once hides only the repeat count.
                 Select Case cboInterval.SelectedIndex
-                    Case -1, 4
+                    Case -1, OnDemand
                         spRunEvery.Visibility = Visibility.Collapsed
                         spRunAt.Visibility = Visibility.Collapsed
                         tbRunsOnly.Visibility = Visibility.Visible
 
-                    Case 0
+                    Case Once
                         spRunEvery.Visibility = Visibility.Collapsed
                         tbRunsOnly.Visibility = Visibility.Visible
                 End Select
